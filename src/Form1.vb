@@ -175,7 +175,7 @@ Public Class Form1
     ''' same order. NbPhotosATraiter must be 0 on entry, because the count adds to it.
     ''' </summary>
     Private Sub EtablirListePhotos()
-        NewFolder = selectedFolder & "\Recadrées"
+        NewFolder = selectedFolder & System.IO.Path.DirectorySeparatorChar & "Recadrées"
         Me.Text = "Recadrage de photos : " & " " & selectedFolder
         Dim fs As System.IO.FileStream
         Dim repertoire As String
@@ -513,7 +513,7 @@ Public Class Form1
         Dim myEncoderParameter As New EncoderParameter(myEncoder, 99L)
         myEncoderParameters.Param(0) = myEncoderParameter
 
-        Dim finFichier As String = selectedFolder & "\Recadrées" & Photos(CurrentPhoto).Nom
+        Dim finFichier As String = selectedFolder & System.IO.Path.DirectorySeparatorChar & "Recadrées" & Photos(CurrentPhoto).Nom
         Dim dirName As String = selectedFolder & "\Recadrées" & Photos(CurrentPhoto).Folder
         Try
             System.IO.Directory.CreateDirectory(dirName)
@@ -531,7 +531,7 @@ Public Class Form1
                 Photos(CurrentPhoto).Bottom - Photos(CurrentPhoto).Top, _
                 GraphicsUnit.Pixel)
         g.Dispose()
-        resisedPhoto.Save(selectedFolder & "\Recadrées" & Photos(CurrentPhoto).Nom, jpegCodec, myEncoderParameters)
+        resisedPhoto.Save(finFichier, jpegCodec, myEncoderParameters)
         Photos(CurrentPhoto).recadreW = photoWidth
         Photos(CurrentPhoto).recadreH = photoHeight
     End Sub
