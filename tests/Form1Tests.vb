@@ -35,8 +35,8 @@ Public Class Form1Tests
         End Using
     End Sub
 
-    Private Function Ouvrir() As Form1
-        Dim f As New Form1()
+    Private Function Ouvrir(Optional f As Form1 = Nothing) As Form1
+        If f Is Nothing Then f = New Form1()
         forms.Add(f)
         f.Show()
         Application.DoEvents()
@@ -112,10 +112,7 @@ Public Class Form1Tests
         ' The main form, as the application's start names it.
         Dim app As New My.MyApplication()
         Protégé(GetType(My.MyApplication), "OnCreateMainForm", app)
-        Dim f As Form1 = Assert.IsType(Of Form1)(GetType(My.MyApplication).GetProperty("MainForm", caché).GetValue(app))
-        forms.Add(f)
-        f.Show()
-        Application.DoEvents()
+        Dim f As Form1 = Ouvrir(Assert.IsType(Of Form1)(GetType(My.MyApplication).GetProperty("MainForm", caché).GetValue(app)))
         Assert.Equal("Recadrage de photos :  " & dossier, f.Text)
         Assert.Equal({"Données", "Photos", "Mode d'emploi"}, f.TabControl.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
         Assert.Equal("300", f.TextBoxLargeur.Text)
