@@ -330,6 +330,9 @@ Public Class Form1
             ' the user is sent back to the first tab.
             Me.KeyPreview = True
             CurrentPhoto = 0
+            ' The folder or the size may have changed since the last visit, so the photo is loaded
+            ' afresh.
+            LastPhotoLoaded = -1
             ' CurrentPhoto ends on the last photo of the leading run already cropped at the
             ' current size, or on 0 if the first photo is not.
             For i As Integer = 0 To NbPhotosATraiter - 1

@@ -185,6 +185,12 @@ Public Class Form1Tests
         Assert.True(EstRouge(f, 140, 100))
         Assert.False(EstRouge(f, 160, 100))
         Assert.NotNull(f.PictureBoxZoom.Image)
+
+        f.TabControl.SelectedIndex = 0
+        f.TextBoxLargeur.Text = "200"
+        f.TabControl.SelectedIndex = 1
+        Application.DoEvents()
+        Assert.Equal(New Size(200, 200), f.PictureBox.Image.Size)
     End Sub
 
     <Fact>
