@@ -347,6 +347,10 @@ Public Class Form1
             TabControl.SelectedIndex = 0
         End If
     End Sub
+    Private Sub TabPagePhotos_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabPagePhotos.Leave
+        ' The navigation keys belong to the Photos tab alone.
+        Me.KeyPreview = False
+    End Sub
     Private Sub LoadPhoto(ByVal num As Integer)
         ' Returns at once when this photo is already loaded, so a resize does not reload or reset
         ' it.

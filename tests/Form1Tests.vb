@@ -90,8 +90,9 @@ Public Class Form1Tests
         Souris(f.PictureBox, "OnMouseUp", bouton, x1, y1)
     End Sub
 
-    Private Sub Touche(f As Form1, k As Keys)
-        Protégé(GetType(Control), "OnKeyDown", f, New KeyEventArgs(k))
+    ' A key pressed in the control, as its window receives it.
+    Private Sub Touche(c As Control, k As Keys)
+        Protégé(GetType(Control), "ProcessKeyMessage", c, Message.Create(c.Handle, &H100, New IntPtr(k), IntPtr.Zero))
     End Sub
 
     Private Function EstRouge(f As Form1, x As Integer, y As Integer) As Boolean
@@ -242,6 +243,11 @@ Public Class Form1Tests
 
         Touche(f, Keys.Up)
         Assert.True(File.Exists(Path.Combine(dossier, "Recadrées", "a.jpg")))
+        Assert.EndsWith("c.jpg", f.Text)
+
+        ' Back on Données, a key typed in a text box neither saves nor moves.
+        f.TabControl.SelectedIndex = 0
+        Touche(f.TextBoxHauteur, Keys.Enter)
         Assert.EndsWith("c.jpg", f.Text)
     End Sub
 
