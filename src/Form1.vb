@@ -252,24 +252,30 @@ Public Class Form1
                     ' Folder|Nom|Top|Bottom|Left|right|Zoom|ZoomMini|recadreH|recadreW. The
                     ' implicit conversions parse with the current culture, the same culture
                     ' ToString used in SaveData.
-                    Dim ficTab() As String = Microsoft.VisualBasic.Split(ficLu(i), "|")
-                    For j As Integer = 0 To NbPhotosATraiter - 1
-                        If Photos(j).Nom = ficTab(1) Then
-                            Photos(j).Top = ficTab(2)
-                            Photos(j).Bottom = ficTab(3)
-                            Photos(j).Left = ficTab(4)
-                            Photos(j).right = ficTab(5)
-                            Photos(j).Zoom = ficTab(6)
-                            Photos(j).ZoomMini = ficTab(7)
-                            Photos(j).recadreH = ficTab(8)
-                            Photos(j).recadreW = ficTab(9)
-                        End If
-                    Next
+                    ' A line that does not parse is skipped, and the next lines are still read.
+                    Try
+                        Dim ficTab() As String = Microsoft.VisualBasic.Split(ficLu(i), "|")
+                        For j As Integer = 0 To NbPhotosATraiter - 1
+                            If Photos(j).Nom = ficTab(1) Then
+                                Photos(j).Top = ficTab(2)
+                                Photos(j).Bottom = ficTab(3)
+                                Photos(j).Left = ficTab(4)
+                                Photos(j).right = ficTab(5)
+                                Photos(j).Zoom = ficTab(6)
+                                Photos(j).ZoomMini = ficTab(7)
+                                Photos(j).recadreH = ficTab(8)
+                                Photos(j).recadreW = ficTab(9)
+                            End If
+                        Next
+                    Catch ex As Exception
+                    End Try
                 Next
                 fs.Close()
             End If
 
         Catch ex As Exception
+            ' A folder that could not be listed holds no photos.
+            NbPhotosATraiter = 0
         End Try
     End Sub
     Private Sub ButtonChoixPhotos_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonChoixPhotos.Click

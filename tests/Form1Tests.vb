@@ -262,6 +262,9 @@ Public Class Form1Tests
         Touche(f, Keys.Enter)
         Dim second As String = f.Text
         f.Close()
+        ' A blank line in MemoRecadrages.txt does not stop the reading of the lines after it.
+        Dim memo As String = Path.Combine(dossier, "MemoRecadrages.txt")
+        File.WriteAllLines(memo, {""}.Concat(File.ReadAllLines(memo)))
 
         f = Ouvrir()
         f.TabControl.SelectedIndex = 1
