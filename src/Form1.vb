@@ -281,6 +281,12 @@ Public Class Form1
     Private Sub ButtonChoixPhotos_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonChoixPhotos.Click
 
         FolderBrowserDialog.Description = "Sélectionner le dossier de photos"
+        ' The framings of the folder being left are kept before another is listed. A folder that
+        ' cannot be written does not stop the choice.
+        Try
+            SaveData()
+        Catch ex As Exception
+        End Try
         ' Reset before listing, because EtablirListePhotos adds to the count.
         NbPhotosATraiter = 0
 
@@ -743,7 +749,7 @@ Public Class Form1
 
     ''' <summary>
     ''' Stores each photo's framing in MemoRecadrages.txt inside the photo folder. It is called when
-    ''' the form closes.
+    ''' the form closes and before another folder is chosen.
     ''' </summary>
     Private Sub SaveData()
 
