@@ -609,7 +609,10 @@ Public Class Form1
                 Photos(CurrentPhoto).Bottom - Photos(CurrentPhoto).Top, _
                 GraphicsUnit.Pixel)
             g.Dispose()
+            ' The copy on screen until now is released.
+            Dim ancienne As Image = PictureBox.Image
             PictureBox.Image = resisedPhoto.Clone
+            ancienne.Dispose()
             memoMouseX = mouseX
             memoMouseY = mouseY
         End If
@@ -695,7 +698,9 @@ Public Class Form1
                     Photos(CurrentPhoto).Bottom - Photos(CurrentPhoto).Top, _
                     GraphicsUnit.Pixel)
                 g.Dispose()
+                Dim ancienne As Image = PictureBox.Image
                 PictureBox.Image = resisedPhoto.Clone
+                ancienne.Dispose()
                 memoMouseX = mouseX
                 memoMouseY = mouseY
             End If
