@@ -623,7 +623,7 @@ Public Class Form1
             ' 1.1. A downward drag gives less than 1.
             zoomF = (memoMouseY - mouseY) * 0.004 + 1
             Dim zoom As Single = Photos(CurrentPhoto).Zoom
-            zoom = CSng(zoom * zoomF)
+            zoom = zoom * zoomF
             ' ZoomMini is the fit zoom set in LoadPhoto. zoomF is scaled by the same amount, so
             ' the crop grows only until it reaches the size it had at that fit.
             If zoom < Photos(CurrentPhoto).ZoomMini Then
@@ -749,7 +749,7 @@ Public Class Form1
         End If
 
         g.Dispose()
-        PictureBoxZoom.Image = CType(photoZoom.Clone, Bitmap)
+        PictureBoxZoom.Image = photoZoom.Clone
     End Sub
 
     ''' <summary>
