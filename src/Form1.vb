@@ -177,7 +177,6 @@ Public Class Form1
     Private Sub EtablirListePhotos()
         NewFolder = selectedFolder & System.IO.Path.DirectorySeparatorChar & "Recadrées"
         Me.Text = "Recadrage de photos : " & " " & selectedFolder
-        Dim fs As System.IO.FileStream
         Dim repertoire As String
         Try
             For Each Dossier As String In _
@@ -243,7 +242,6 @@ Public Class Form1
 
             repertoire = selectedFolder & "\MemoRecadrages.txt"
             If System.IO.File.Exists(repertoire) Then
-                fs = System.IO.File.OpenRead(repertoire)
                 Dim ficLu() As String = System.IO.File.ReadAllLines(repertoire)
                 ' Stops before the last line, because SaveData always ends the file with an empty
                 ' line.
@@ -270,7 +268,6 @@ Public Class Form1
                     Catch ex As Exception
                     End Try
                 Next
-                fs.Close()
             End If
 
         Catch ex As Exception
@@ -802,9 +799,7 @@ Public Class Form1
         filename = My.Application.Info.DirectoryPath & "\RedimJPegData.txt"
 
         If System.IO.File.Exists(filename) Then
-            Dim fs As System.IO.FileStream = System.IO.File.OpenRead(filename)
             Dim ficLu() As String = System.IO.File.ReadAllLines(filename)
-            fs.Close()
 
 
             Dim data() As String = Microsoft.VisualBasic.Split(ficLu(0), "|")
