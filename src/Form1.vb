@@ -177,7 +177,7 @@ Public Class Form1
     Private Sub EtablirListePhotos()
         NewFolder = selectedFolder & System.IO.Path.DirectorySeparatorChar & "Recadrées"
         Me.Text = "Recadrage de photos : " & " " & selectedFolder
-        Dim repertoire As String
+        Dim filename As String
         Try
             For Each Dossier As String In _
                 My.Computer.FileSystem.GetDirectories(selectedFolder, _
@@ -240,9 +240,9 @@ Public Class Form1
 
             CurrentPhoto = 0
 
-            repertoire = selectedFolder & "\MemoRecadrages.txt"
-            If System.IO.File.Exists(repertoire) Then
-                Dim ficLu() As String = System.IO.File.ReadAllLines(repertoire)
+            filename = selectedFolder & "\MemoRecadrages.txt"
+            If System.IO.File.Exists(filename) Then
+                Dim ficLu() As String = System.IO.File.ReadAllLines(filename)
                 ' Stops before the last line, because SaveData always ends the file with an empty
                 ' line.
                 For i As Integer = 0 To ficLu.Length - 2
